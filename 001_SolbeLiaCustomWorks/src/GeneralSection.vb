@@ -1,0 +1,5 @@
+''' <summary>
+''' The profile's general values.
+''' </summary>
+Public Class GeneralSection : Inherits ProfileSection
+End Class
