@@ -10,6 +10,7 @@ Namespace Global.SolbeLia.ProfileEditor
     Public Class ProfileEditorApi : Implements IDisposable
         Private Const ItemPrefix As String = "SolbeLia.ProfileEditor."
         Private Const RegistrationKeepsAlive As Integer = 1
+        Private Shared ReadOnly OwnItem As String = ItemPrefix & Environment.ProcessId
         Private ReadOnly _cookie As Integer
 
         <DllImport("ole32.dll", PreserveSig:=False)>
@@ -29,7 +30,7 @@ Namespace Global.SolbeLia.ProfileEditor
         End Sub
 
         Public Shared Function Register(editor As Application) As IDisposable
-            Dim moniker = CreateItemMoniker("!", ItemPrefix & Environment.ProcessId)
+            Dim moniker = CreateItemMoniker("!", OwnItem)
             Return New ProfileEditorApi(GetRunningObjectTable(0).Register(RegistrationKeepsAlive, editor, moniker))
         End Function
 
@@ -44,7 +45,7 @@ Namespace Global.SolbeLia.ProfileEditor
             While monikers.Next(1, moniker, IntPtr.Zero) = 0
                 Dim displayName As String = Nothing
                 moniker(0).GetDisplayName(context, Nothing, displayName)
-                If displayName.StartsWith("!" & ItemPrefix) AndAlso displayName <> "!" & ItemPrefix & Environment.ProcessId Then
+                If displayName.StartsWith("!" & ItemPrefix) AndAlso displayName <> "!" & OwnItem Then
                     Dim instance As Object = Nothing
                     table.GetObject(moniker(0), instance)
                     instances.Add(instance)
