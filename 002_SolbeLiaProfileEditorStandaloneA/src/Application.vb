@@ -263,7 +263,7 @@ Public Class Application : Inherits System.Windows.Application : Implements IApp
                         Case "-Help", "-?"
                             Dim b As New StringBuilder
                             b.AppendLine("Usage:")
-                            b.AppendLine("{0} [command] {arguments}")
+                            b.AppendLine(String.Format("{0} [command] {{arguments}}", My.Application.Info.AssemblyName))
                             b.AppendLine("Valid commands:")
                             b.AppendLine("-EditProfile {path_to_profile}")
                             b.AppendLine("Opens profile for editing.")
@@ -275,6 +275,9 @@ Public Class Application : Inherits System.Windows.Application : Implements IApp
                             b.AppendLine("Shows this help message.")
                             MessageBox.Show(b.ToString, "Profile Editor Command Line Usage", MessageBoxButton.OK, MessageBoxImage.Information)
                             Me.Shutdown()
+                            Exit Sub
+                        Case Else
+                            Me.Shutdown(ExitCode.InvalidArguments)
                             Exit Sub
                     End Select
 
@@ -312,8 +315,8 @@ Public Class Application : Inherits System.Windows.Application : Implements IApp
             _state = Nothing
         End If
         OnClosing(EventArgs.Empty)
-        _profileEditor.TerminateApplication()
-        _profileEditor.TerminateServices()
+        _profileEditor?.TerminateApplication()
+        _profileEditor?.TerminateServices()
         DirectCast(Me, IApplicationHost).TerminateServices()
         UsageProxy.ProfileEditor.Application.Shutdown()
         SolbeLia.ProfileEditor.Application.TerminateUsageProxy()
@@ -338,11 +341,11 @@ Public Class Application : Inherits System.Windows.Application : Implements IApp
     End Sub
 
     Private Sub IApplicationHost_TerminateServices() Implements IApplicationHost.TerminateServices
-        _userInterfaceFactory.Dispose()
+        _userInterfaceFactory?.Dispose()
         _userInterfaceFactory = Nothing
         _viewFactory = Nothing
         _modeFactory = Nothing
-        _services.Dispose()
+        _services?.Dispose()
         _services = Nothing
 
     End Sub
