@@ -120,11 +120,11 @@ Public Class Application : Inherits System.Windows.Application : Implements IApp
                                     If sectionInfo.IsSubclassOf(GetType(ProfileSection)) AndAlso Not sectionInfo.IsAbstract Then
                                         ' For example, GeneralSection gives generalsection.xml
                                         ' and the title General.
-                                        Dim targeFileName = String.Format("{0}.xml", sectionInfo.Name.ToLowerInvariant)
+                                        Dim targetFileName = String.Format("{0}.xml", sectionInfo.Name.ToLowerInvariant)
                                         ' Existing topic files are never overwritten, so
                                         ' running it again only adds topics for new sections.
-                                        If targetDirectoryInfo.GetFiles(targeFileName).Length = 0 Then
-                                            Dim targetFilePath = String.Concat(targetDirectoryInfo.FullName, "\", targeFileName)
+                                        If targetDirectoryInfo.GetFiles(targetFileName).Length = 0 Then
+                                            Dim targetFilePath = String.Concat(targetDirectoryInfo.FullName, "\", targetFileName)
                                             templateFile.CopyTo(targetFilePath)
                                             Dim templateDoc = New Xml.XmlDocument()
                                             templateDoc.Load(targetFilePath)
