@@ -22,7 +22,7 @@ Imports Xceed.Wpf.DataGrid
 Public Class Application : Inherits System.Windows.Application : Implements IApplicationHost
     Private _diagnosticsService As DiagnosticsService
     Private _profileEditor As SolbeLia.ProfileEditor.Application
-    Private WithEvents _mainUserinterface As IUserInterface
+    Private WithEvents _mainUserInterface As IUserInterface
     Private _state As IDisposable
     Private _userInterfaceFactory As UserInterfaceFactory
     Private _viewFactory As ViewFactory
@@ -39,7 +39,7 @@ Public Class Application : Inherits System.Windows.Application : Implements IApp
 
     Public ReadOnly Property MainUserInterface() As IUserInterface
         Get
-            Return _mainUserinterface
+            Return _mainUserInterface
         End Get
     End Property
 
@@ -285,7 +285,7 @@ Public Class Application : Inherits System.Windows.Application : Implements IApp
             End If
             ' This line is reached for no arguments, -EditProfile, -EditFeatures and the
             ' Activation case. Its Terminated event ends the application.
-            _mainUserinterface = _profileEditor.MainUserInterface
+            _mainUserInterface = _profileEditor.MainUserInterface
         Catch ex As Exception
             Dim sb As New StringBuilder()
             sb.AppendLine("Unhandled exception occured while trying to start CustomWorks Profile Editor:")
@@ -366,7 +366,7 @@ Public Class Application : Inherits System.Windows.Application : Implements IApp
         End Get
     End Property
 
-    Private Sub _mainWindow_Terminated(ByVal sender As Object, ByVal e As EventArgs) Handles _mainUserinterface.Terminated
+    Private Sub _mainUserInterface_Terminated(ByVal sender As Object, ByVal e As EventArgs) Handles _mainUserInterface.Terminated
         Me.Shutdown()
     End Sub
 
