@@ -174,7 +174,7 @@ Public Class Application : Inherits System.Windows.Application : Implements IApp
                                             ' instances and then opens a new editor.
                                             If MessageBox.Show(str.ToString, "Editor already running", MessageBoxButton.YesNo, MessageBoxImage.Information, MessageBoxResult.No) = MessageBoxResult.No Then
                                                 profileEditInstance.GetType.InvokeMember("Activate", BindingFlags.InvokeMethod, Nothing, profileEditInstance, Nothing)
-                                                Me.Shutdown(0)
+                                                Me.Shutdown(ExitCode.Success)
                                                 Exit Sub
                                             End If
                                         End If
@@ -327,7 +327,6 @@ Public Class Application : Inherits System.Windows.Application : Implements IApp
     End Sub
 
     Private Sub IApplicationHost_InitializeServices() Implements IApplicationHost.InitializeServices
-        Dim profileUserInterfaceType = GetType(IPresenter)
         ' _profileEditor must already exist, because the theme and the mode factory depend on
         ' it.
         _userInterfaceFactory = New UserInterfaceFactory()
